@@ -6,6 +6,10 @@ Public Class KopierschutzdienstBIM
     Dim mainthread As Object
     Dim bDebugEvent As Boolean = False
 
+    Public Sub New()
+        InitializeComponent()
+    End Sub
+
     'Das Formular überschreibt den Löschvorgang, um die Komponentenliste zu bereinigen.
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
@@ -56,7 +60,7 @@ Public Class KopierschutzdienstBIM
         WriteToEventLog("Start des Thread mainthread", "QUALEVIA BIM Kopierschutzdienst")
         mainthread.Start()
         WriteToEventLog("Der QUALEVIA BIM Kopierschutzdienst wurde gestartet um: " & Date.Now, "QUALEVIA BIM Kopierschutzdienst")
-        WriteToEventLog("QUALEVIA BIM Kopierschutzdienst läuft auf Port:" & Calletra_Eintrag("Softwareschutz", "ServerPort-BIM", "1009"), "QUALEVIA BIM Kopierschutzdienst")
+        WriteToEventLog("QUALEVIA BIM Kopierschutzdienst läuft auf Port:" & Bechwin_Eintrag("Softwareschutz", "ServerPort-BIM", "1009"), "QUALEVIA BIM Kopierschutzdienst")
     End Sub
 
     Protected Overrides Sub OnStop()
