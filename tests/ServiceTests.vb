@@ -75,6 +75,7 @@ Public Class ServiceTests
             Assert.Contains("Die Funktion >StopStreamServer< wird beendet", log)
             Assert.Contains("Der QUALEVIA Kopierschutzdienst wurde beendet um", log)
         Finally
+            If pid Is Nothing AndAlso File.Exists(lockFile) Then pid = File.ReadAllText(lockFile).Trim()
             If pid IsNot Nothing AndAlso Directory.Exists("/proc/" & pid) Then Run("kill", "-KILL " & pid).WaitForExit(10000)
             Directory.Delete(dir, True)
         End Try
