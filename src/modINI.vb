@@ -1,5 +1,3 @@
-Imports System.IO
-
 Module modINI
 
     '----------------------------------------------------------------------------------------------------
@@ -7,7 +5,7 @@ Module modINI
     '          Windows INI files. Gives the default when the file, the section or the key is missing.
     '----------------------------------------------------------------------------------------------------
     Public Function Bechwin_Eintrag(ByVal section As String, ByVal key As String, ByVal defaultValue As String) As String
-        Dim file As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "quaviZo.ini")
+        Dim file As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "quaviZo.ini")
         Dim inSection As Boolean = False
 
         If Not System.IO.File.Exists(file) Then Return defaultValue
@@ -16,8 +14,9 @@ Module modINI
             If line.StartsWith("[") AndAlso line.EndsWith("]") Then
                 inSection = String.Equals(line.Substring(1, line.Length - 2).Trim(), section, StringComparison.OrdinalIgnoreCase)
             ElseIf inSection AndAlso line.Contains("=") Then
-                If String.Equals(line.Substring(0, line.IndexOf("=")).Trim(), key, StringComparison.OrdinalIgnoreCase) Then
-                    Return line.Substring(line.IndexOf("=") + 1).Trim()
+                Dim equals As Integer = line.IndexOf("=")
+                If String.Equals(line.Substring(0, equals).Trim(), key, StringComparison.OrdinalIgnoreCase) Then
+                    Return line.Substring(equals + 1).Trim()
                 End If
             End If
         Next
