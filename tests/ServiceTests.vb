@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Net
-Imports System.Net.Sockets
-Imports Xunit
-
 Public Class ServiceTests
 
     Private Shared Function Run(ByVal file As String, ByVal args As String, Optional ByVal eventLog As String = Nothing) As Process
