@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Threading
-Imports System.io
+Imports System.IO
 
 Module modIPConnect
 
