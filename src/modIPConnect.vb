@@ -17,7 +17,6 @@ Module modIPConnect
     ''' straight back to waiting for the next one.
     ''' </summary>
     Public Sub ListenToNewConnection()
-        Dim answer As String = ""
         Dim localAdd As Net.IPEndPoint
 
         ' Binds to all local IPv4 addresses on the port that Bechwin_Eintrag returns.
@@ -55,7 +54,6 @@ Module modIPConnect
         Dim myReadBuffer(1024) As Byte
         Dim receive As Integer
         Dim answer As String = ""
-        Dim checklicsuccess As Boolean = True
 
         Try
             ' The request content is ignored; each read, up to 1025 bytes, gets one reply. A read
